@@ -1,0 +1,28 @@
+''' <summary>
+''' Groups the step flows for one message type. TypeMenssage is the key that FindMessage matches.
+''' </summary>
+Class Message
+
+    Private _StepflowList As New List(Of Stepflow)
+
+    Public Property StepflowList As List(Of Stepflow)
+        Get
+            Return _StepflowList
+        End Get
+        Set(value As List(Of Stepflow))
+            _StepflowList = value
+        End Set
+    End Property
+
+    Private _TypeMenssage As String
+    Public Property TypeMenssage As String
+        Get
+            Return _TypeMenssage
+        End Get
+        Set(value As String)
+            _TypeMenssage = value
+        End Set
+    End Property
+
+
+End Class

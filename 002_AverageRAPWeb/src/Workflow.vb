@@ -1,0 +1,42 @@
+Class Workflow
+
+    Private _StartupList As New List(Of Stepflow)
+
+    Public Property StartupList As List(Of Stepflow)
+        Get
+            Return _StartupList
+        End Get
+        Set(value As List(Of Stepflow))
+            _StartupList = value
+        End Set
+    End Property
+
+    Private _MessagesList As New List(Of Message)
+
+    Public Property MessagesList As List(Of Message)
+        Get
+            Return _MessagesList
+        End Get
+        Set(value As List(Of Message))
+            _MessagesList = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' Returns the first message whose TypeMenssage equals the argument. Returns Nothing when no
+    ''' message matches or the list is empty.
+    ''' </summary>
+    Public Function FindMessage(typeMenssage As String) As Message
+
+        FindMessage = Nothing
+
+        For Each message As Message In MessagesList
+            If message.TypeMenssage = typeMenssage Then
+                FindMessage = message
+                Exit For
+            End If
+        Next
+
+    End Function
+
+End Class

@@ -224,7 +224,7 @@ Public Class FrmPrinc
             If ObjRAP.Run(False) Then
 
                 ' The branch depends on the MessageType of the first entry. Any value other than
-                ' "postpone" or "prediagnostic" is treated as a status query.
+                ' "postpone", "insert" or "update" is treated as a status query.
                 Mes = ObjRAP.ExecutionList(0).MessageType.ToLower
 
                 If Mes = "postpone" Then
@@ -236,7 +236,7 @@ Public Class FrmPrinc
                     lblMsg.Text &= String.Format("A nova data de Validade é : {0} ", objStatus.Postpone.DataValidade)
                     MsgBox("Operação realizada com sucesso.", MsgBoxStyle.Information, Me.Text)
                 Else
-                    If Mes = "prediagnostic" Then
+                    If Mes = "insert" Or Mes = "update" Then
                         If CType(ObjRAP.ExecutionList(0), DrawbackPrediagnostic).ErrorMessage = String.Empty Then
                             SetFormOperation(Operations.DiagnosticOK)
                             MsgBox("Operação realizada com sucesso.", MsgBoxStyle.Information, Me.Text)

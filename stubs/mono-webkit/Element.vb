@@ -29,9 +29,11 @@ Public Class Element
     Public Function GetElementsByTagName(name As String) As IElementCollection Implements IElement.GetElementsByTagName
         Return New ElementCollection(Page, Html.Descendants(name.ToLowerInvariant()))
     End Function
+    ''' <summary>As in Internet Explorer, an element without text gives Nothing.</summary>
     Public Property InnerText As String Implements IElement.InnerText
         Get
-            Return HtmlEntity.DeEntitize(Html.InnerText)
+            Dim text As String = HtmlEntity.DeEntitize(Html.InnerText)
+            Return If(text = String.Empty, Nothing, text)
         End Get
         Set(value As String)
             Throw New NotSupportedException

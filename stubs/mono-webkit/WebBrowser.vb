@@ -177,6 +177,9 @@ Public Class Engine
     End Sub
     Public Sub Shutdown()
     End Sub
+    ' The control refreshes (reload if expired) when a dialog disables its form: pages here never expire.
+    Public Sub Reload(options As ReloadOption)
+    End Sub
 
     Public Event LoadStarted As LoadStartedEventHandler
     Public Event LoadCommited As LoadCommitedEventHandler

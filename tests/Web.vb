@@ -74,4 +74,32 @@ Public Module Web
         Return If(element Is Nothing, Nothing, element.InnerText)
     End Function
 
+    ''' <summary>Opens a page in the browser and waits until it has loaded.</summary>
+    Public Sub Open(browser As WebBrowser, url As String)
+        Dim loaded As Boolean = False
+        Dim handler As WebBrowserDocumentCompletedEventHandler = Sub(sender, e) loaded = True
+        AddHandler browser.DocumentCompleted, handler
+        browser.Navigate(url)
+        While Not loaded
+            Application.DoEvents()
+        End While
+        RemoveHandler browser.DocumentCompleted, handler
+    End Sub
+
+    ''' <summary>
+    ''' Runs the shipped XML_Navigation.xml on a request file against the Siscomex Web stand-in, with the
+    ''' program's list: 0 prediagnostic, 1 status analysis, 2 postpone.
+    ''' </summary>
+    Public Function RunShippedScript(browser As WebBrowser, requestFile As String, ParamArray actions As BasicAction()) As Boolean
+        SiscomexWeb.Server.Start(SiscomexWeb.Server.DefaultPort)
+        Dim translate As New Average.TranslateFile.TranslateFile(requestFile)
+        translate.Convert()
+        Dim rap As New Average.RAPWeb.RAPWeb(browser, NewPanel())
+        rap.ScriptRapt = New XmlDocument()
+        rap.ScriptRapt.Load(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "XML_Navigation.xml"))
+        rap.DataRapt = translate.XmlObject
+        rap.ExecutionList.AddRange(actions)
+        Return rap.Run()
+    End Function
+
 End Module

@@ -15,9 +15,10 @@ Public Class Server
     ''' <summary>Starts serving on localhost at this port, once per process.</summary>
     Public Shared Sub Start(port As Integer)
         If _listener IsNot Nothing Then Return
-        _listener = New HttpListener()
-        _listener.Prefixes.Add(String.Format("http://localhost:{0}/", port))
-        _listener.Start()
+        Dim listener As New HttpListener()
+        listener.Prefixes.Add(String.Format("http://localhost:{0}/", port))
+        listener.Start()
+        _listener = listener
         Dim loopThread As New Threading.Thread(AddressOf Listen) With {.IsBackground = True}
         loopThread.Start()
     End Sub

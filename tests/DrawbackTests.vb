@@ -3,13 +3,6 @@ Imports Average.DrawbackAutomation
 ''' <summary>The shipped script and the page readers against the Siscomex Web stand-in.</summary>
 Public Class DrawbackTests
 
-    Private Shared Function Register(browser As WebBrowser, idPedido As String, Optional ncm As String = "84713012") As DrawbackPrediagnostic
-        Dim prediagnostic As New DrawbackPrediagnostic()
-        Assert.True(RunShippedScript(browser, RequestFile.Insert(RequestFile.TempPath(idPedido & ".txt"), idPedido, ncm),
-                                     prediagnostic, New DrawbackStatusAnalise(), New DrawbackPostpone()))
-        Return prediagnostic
-    End Function
-
     <Fact>
     Public Sub ShippedScriptRegistersAnInsert()
         Dim prediagnostic As DrawbackPrediagnostic = Register(NewBrowser(), "PEDINS01")

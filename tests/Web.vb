@@ -1,4 +1,5 @@
 Imports System.Net
+Imports Average.DrawbackAutomation
 Imports Average.RAPWeb
 
 ''' <summary>
@@ -100,6 +101,14 @@ Public Module Web
         rap.DataRapt = translate.XmlObject
         rap.ExecutionList.AddRange(actions)
         Return rap.Run()
+    End Function
+
+    ''' <summary>Registers an act through the shipped script and returns the prediagnostic read.</summary>
+    Public Function Register(browser As WebBrowser, idPedido As String, Optional ncm As String = "84713012") As DrawbackPrediagnostic
+        Dim prediagnostic As New DrawbackPrediagnostic()
+        Assert.True(RunShippedScript(browser, RequestFile.Insert(RequestFile.TempPath(idPedido & ".txt"), idPedido, ncm),
+                                     prediagnostic, New DrawbackStatusAnalise(), New DrawbackPostpone()))
+        Return prediagnostic
     End Function
 
 End Module

@@ -90,7 +90,8 @@ Public Class RAPWebTests
             </Workflow>,
             <Messages><Message Id="1" Type="Consult"><Header><IDPedido>P1</IDPedido><IDAto>20260000001</IDAto></Header></Message></Messages>)
 
-        Assert.Throws(Of RAPWebWorkingException)(Function() rap.Run())
+        Dim ex As RAPWebWorkingException = Assert.Throws(Of RAPWebWorkingException)(Function() rap.Run())
+        Assert.Equal("O endereço de destino esperado para esta operação não foi alcançado.", ex.Message)
         Assert.Equal("20260000001", Field(browser, "ato"))
         Assert.Equal("P1", Field(browser, "pedido"))
         Assert.Equal(Page("echo?ato=20260000001&pedido=P1"), browser.Url.ToString())

@@ -26,9 +26,6 @@ Public Class Element
             Return New ElementCollection(Page, Html.ChildNodes)
         End Get
     End Property
-    Public Function GetElementsByTagName(name As String) As IElementCollection Implements IElement.GetElementsByTagName
-        Return New ElementCollection(Page, Html.Descendants(name.ToLowerInvariant()))
-    End Function
     ''' <summary>As in Internet Explorer, an element without text gives Nothing.</summary>
     Public Property InnerText As String Implements IElement.InnerText
         Get
@@ -46,11 +43,6 @@ Public Class Element
         Set(value As String)
             Throw New NotSupportedException
         End Set
-    End Property
-    Public ReadOnly Property TagName As String Implements IElement.TagName
-        Get
-            Return Html.Name.ToUpperInvariant()
-        End Get
     End Property
 
     Public Function HasAttribute(name As String) As Boolean Implements IElement.HasAttribute
@@ -117,6 +109,14 @@ Public Class Element
         Set(value As String)
             Throw New NotSupportedException
         End Set
+    End Property
+    Public Function GetElementsByTagName(name As String) As IElementCollection Implements IElement.GetElementsByTagName
+        Throw New NotSupportedException
+    End Function
+    Public ReadOnly Property TagName As String Implements IElement.TagName
+        Get
+            Throw New NotSupportedException
+        End Get
     End Property
     Public ReadOnly Property OffsetParent As IElement Implements IElement.OffsetParent
         Get

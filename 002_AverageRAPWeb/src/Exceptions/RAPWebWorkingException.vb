@@ -2,7 +2,12 @@ Namespace Exceptions
 Public Class RAPWebWorkingException
     Inherits Exception
 
-    Private Message As String
+    Private _Message As String
+    Public Overrides ReadOnly Property Message As String
+        Get
+            Return _Message
+        End Get
+    End Property
     Enum RapTypeException
         None = 0
         NavigatetimeOut = 1
@@ -15,16 +20,16 @@ Public Class RAPWebWorkingException
         ' leaves it Nothing.
         Select Case typeException
             Case RapTypeException.None
-                Me.Message = ""
+                Me._Message = ""
 
             Case RapTypeException.NavigatetimeOut
-                Me.Message = "O tempo maximo para conclusão da navegação foi exedido."
+                Me._Message = "O tempo maximo para conclusão da navegação foi exedido."
 
             Case RapTypeException.CheckDestination
-                Me.Message = "O endereço de destino esperado para esta operação não foi alcançado."
+                Me._Message = "O endereço de destino esperado para esta operação não foi alcançado."
 
             Case RapTypeException.WhaitTimeout
-                Me.Message = "O tempo maximo para conclusão da operação foi exedido."
+                Me._Message = "O tempo maximo para conclusão da operação foi exedido."
 
         End Select
     End Sub

@@ -5,7 +5,7 @@ Public Class DrawbackTests
 
     <Fact>
     Public Sub ShippedScriptRegistersAnInsert()
-        Dim prediagnostic As DrawbackPrediagnostic = Register(NewBrowser(), "PEDINS01")
+        Dim prediagnostic As DrawbackPrediagnostic = Register(New WebBrowser(), "PEDINS01")
 
         Assert.Matches("^" & Today.Year & "\d{7}$", prediagnostic.NumeroAto)
         Assert.Equal("PEDINS01", prediagnostic.IdPedido)
@@ -15,7 +15,7 @@ Public Class DrawbackTests
 
     <Fact>
     Public Sub ReadersGiveStatusDatesAndPostponement()
-        Dim browser As WebBrowser = NewBrowser()
+        Dim browser As WebBrowser = New WebBrowser()
         Dim numero As String = Register(browser, "PEDRDR01").NumeroAto
         Dim header As XmlNode = ToXml(<Header><IDPedido>PEDRDR01</IDPedido></Header>).DocumentElement
 
@@ -35,7 +35,7 @@ Public Class DrawbackTests
 
     <Fact>
     Public Sub PageErrorsComeOutAsErrorMessage()
-        Dim browser As WebBrowser = NewBrowser()
+        Dim browser As WebBrowser = New WebBrowser()
         Assert.Equal("NCM 8471301 inválida: a NCM deve ter 8 dígitos.", Register(browser, "PEDERR01", "8471301").ErrorMessage)
 
         Open(browser, "http://localhost:8088/ato/status?ato=20009999999")

@@ -60,7 +60,7 @@ Public Class ProgramTests
 
     <Fact>
     Public Sub PostponeMovesTheValidityOneYear()
-        Dim numero As String = Register(NewBrowser(), "PEDJ4").NumeroAto
+        Dim numero As String = Register(New WebBrowser(), "PEDJ4").NumeroAto
         Dim file As String = RequestFile.Write(Request("PEDJ4P"), RequestFile.Ped("PEDJ4", numero, "P"))
         Using run As New ProgramRun(file & "," & ProgramRun.Key)
             run.PressReturn()
@@ -71,7 +71,7 @@ Public Class ProgramTests
 
     <Fact>
     Public Sub ConsultWritesTheStatusAtOnce()
-        Dim numero As String = Register(NewBrowser(), "PEDJ5").NumeroAto
+        Dim numero As String = Register(New WebBrowser(), "PEDJ5").NumeroAto
         Dim file As String = RequestFile.Write(Request("PEDJ5C"), RequestFile.Ped("PEDJ5", numero, "C"))
         Using run As New ProgramRun(file & "," & ProgramRun.Key)
             run.PressReturn()

@@ -22,7 +22,7 @@ Public Class RAPWebTests
 
     <Fact>
     Public Sub ScriptFillsAndSubmitsAForm()
-        Dim browser As WebBrowser = NewBrowser()
+        Dim browser As WebBrowser = New WebBrowser()
         Dim rap = NewRAPWeb(browser,
             <Workflow><%= Startup(Page("form.html")) %>
                 <Messages><Message Type="Insert"><Stepflow Type="Execute" ElementGroup="Header">
@@ -45,7 +45,7 @@ Public Class RAPWebTests
 
     <Fact>
     Public Sub FieldValuesComeFromValueAttributeChildAndItemText()
-        Dim browser As WebBrowser = NewBrowser()
+        Dim browser As WebBrowser = New WebBrowser()
         Dim rap = NewRAPWeb(browser,
             <Workflow><%= Startup(Page("form.html")) %>
                 <Messages><Message Type="Update">
@@ -79,7 +79,7 @@ Public Class RAPWebTests
 
     <Fact>
     Public Sub LinksUrisAndDestinationChecks()
-        Dim browser As WebBrowser = NewBrowser()
+        Dim browser As WebBrowser = New WebBrowser()
         Dim rap = NewRAPWeb(browser,
             <Workflow><%= Startup(Page("form.html")) %>
                 <Messages><Message Type="Consult"><Stepflow Type="Execute" ElementGroup="Header">
@@ -100,7 +100,7 @@ Public Class RAPWebTests
     <Fact>
     Public Sub LoopRunsPerItemAndIfOnlyWhenValueMatches()
         Dim recorder As New Recorder()
-        Dim rap = NewRAPWeb(NewBrowser(),
+        Dim rap = NewRAPWeb(New WebBrowser(),
             <Workflow><Messages><Message Type="Insert">
                 <Stepflow Type="Loop" ElementLoop="Itens">
                     <ExecutionList ListIndex="0"/>
@@ -117,7 +117,7 @@ Public Class RAPWebTests
 
     <Fact>
     Public Sub ExitAndFailedActionStopTheRun()
-        Dim browser As WebBrowser = NewBrowser()
+        Dim browser As WebBrowser = New WebBrowser()
         Dim first As New Recorder() With {.Result = False}
         Dim second As New Recorder()
         Dim workflow = <Workflow><Messages><Message Type="Insert">
@@ -139,7 +139,7 @@ Public Class RAPWebTests
     <Fact>
     Public Sub OperationSetsThePanel()
         Dim panel As OperationPanel = NewPanel()
-        Dim rap As New Average.RAPWeb.RAPWeb(NewBrowser(), panel)
+        Dim rap As New Average.RAPWeb.RAPWeb(New WebBrowser(), panel)
         rap.ScriptRapt = ToXml(<RAPWeb><Workflow><Startup><Stepflow Type="OperationSet">
                                    <Operation Title="Conectando" Message="Aguarde" Image="1" BackColor="SlateGray" SendButton="True"/>
                                </Stepflow></Startup></Workflow></RAPWeb>)
@@ -154,14 +154,14 @@ Public Class RAPWebTests
 
     <Fact>
     Public Sub MessageTypeMissingFromTheScriptThrows()
-        Dim rap = NewRAPWeb(NewBrowser(), <Workflow><Messages><Message Type="Insert"/></Messages></Workflow>,
+        Dim rap = NewRAPWeb(New WebBrowser(), <Workflow><Messages><Message Type="Insert"/></Messages></Workflow>,
                             <Messages><Message Id="1" Type="Postpone"/></Messages>)
         Assert.ThrowsAny(Of Exception)(Function() rap.Run())
     End Sub
 
     <Fact>
     Public Sub DisposeReleasesAWaitForTheUser()
-        Dim rap = NewRAPWeb(NewBrowser(), <Workflow><Startup><Stepflow Type="WaitUserAction"/></Startup></Workflow>, Nothing)
+        Dim rap = NewRAPWeb(New WebBrowser(), <Workflow><Startup><Stepflow Type="WaitUserAction"/></Startup></Workflow>, Nothing)
         Dim timer As New Timer() With {.Interval = 300, .Enabled = True}
         AddHandler timer.Tick, Sub() rap.Dispose()
 

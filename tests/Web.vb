@@ -42,10 +42,6 @@ Public Module Web
         End While
     End Sub
 
-    Public Function NewBrowser() As WebBrowser
-        Return New WebBrowser()
-    End Function
-
     Public Function NewPanel() As OperationPanel
         Dim icons As New ImageList()
         For i As Integer = 0 To 3

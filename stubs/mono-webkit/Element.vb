@@ -64,8 +64,9 @@ Public Class Element
             Html.Attributes.Remove("checked")
         Else
             If GetAttribute("type").ToLowerInvariant() = "radio" Then
+                Dim group As String = Html.GetAttributeValue("name", "")
                 For Each radio As HtmlNode In Page.Html.Descendants("input")
-                    If radio.GetAttributeValue("name", "") = GetAttribute("name") Then radio.Attributes.Remove("checked")
+                    If radio.GetAttributeValue("name", "") = group Then radio.Attributes.Remove("checked")
                 Next
             End If
             Html.SetAttributeValue("checked", "checked")

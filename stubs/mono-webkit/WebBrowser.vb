@@ -162,10 +162,6 @@ Public Class Engine
         Open(url, Nothing)
     End Sub
 
-    Public Sub Go(url As String, flags As LoadFlags)
-        Open(url, Nothing)
-    End Sub
-
     ' The control's own calls (size, focus, visibility, disposal): nothing is drawn, so nothing to do.
     Public Sub Resize(width As Integer, height As Integer)
     End Sub

@@ -58,8 +58,11 @@ Public Class ProgramRun
         Xdotool(String.Format("mousemove --window {0} 20 10 click 1", WaitFor("^Enviar para Analise$")))
     End Sub
 
+    ''' <summary>Waits for the program to end, and checks that it ended without a fault (exit code 0).</summary>
     Public Function Exited() As Boolean
-        Return _process.WaitForExit(30000)
+        If Not _process.WaitForExit(30000) Then Return False
+        Assert.Equal(0, _process.ExitCode)
+        Return True
     End Function
 
     ''' <summary>Closes the main window as a window manager does, with a WM_DELETE_WINDOW message.</summary>

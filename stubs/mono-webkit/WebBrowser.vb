@@ -38,6 +38,9 @@ Public Class EngineProxy
 
     Public Sub New(serverType As Type)
         MyBase.New(serverType)
+        ' Mono runs a call on a context-bound proxy without Invoke when the calling thread's context is the
+        ' proxy's; the finalizer thread at exit has none, as a new proxy has: give the proxy a context of its own.
+        GetType(RealProxy).GetField("_targetContext", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(Me, New Contexts.Context())
         _engine = New Engine(GetTransparentProxy())
     End Sub
 

@@ -19,6 +19,7 @@ Public Class RAPWeb
     ''' </summary>
     Private WithEvents wb As WebBrowser
     Dim _panel As OperationPanel
+    Private _OwnBrowser As Boolean
 
 #Region "TimeOut"
     Private NavigateComplete As Boolean = False
@@ -72,12 +73,15 @@ Public Class RAPWeb
     Public Sub New()
         wb = New WebBrowser
         wb.ScriptErrorsSuppressed = True
+        _OwnBrowser = True
         _ExecutionList = New List(Of BasicAction)
     End Sub
     Public Sub New(ByRef WBrowser As WebBrowser, ByRef Panel As OperationPanel)
-        ' The default constructor supplies the empty ExecutionList. The browser is then replaced
-        ' by the caller's, which keeps its own ScriptErrorsSuppressed setting.
+        ' The default constructor supplies the empty ExecutionList. Its browser is then released
+        ' and replaced by the caller's, which keeps its own ScriptErrorsSuppressed setting.
         Me.New()
+        wb.Dispose()
+        _OwnBrowser = False
         wb = WBrowser
         _panel = Panel
     End Sub
@@ -203,19 +207,22 @@ Public Class RAPWeb
             Case Stepflow.TypesStepflow.Loop
 
                 ' Runs the whole element list once per child of the named group. With ElementLoop
-                ' "Items" and <Items><Item/><Item/></Items>, the list runs twice.
-                For Each act As XmlNode In GetNodeChild(node, Sf.ElementLoop).ChildNodes
+                ' "Items" and <Items><Item/><Item/></Items>, the list runs twice. With no such group,
+                ' or no node at startup, it does not run.
+                If Not GetNodeChild(node, Sf.ElementLoop) Is Nothing Then
+                    For Each act As XmlNode In GetNodeChild(node, Sf.ElementLoop).ChildNodes
 
-                    For Each otherElement As ElementBase In Sf.ElementsList
+                        For Each otherElement As ElementBase In Sf.ElementsList
 
-                        r = ExecuteAct(otherElement, act)
-                        If Not r Then
-                            Return False
-                        End If
+                            r = ExecuteAct(otherElement, act)
+                            If Not r Then
+                                Return False
+                            End If
+
+                        Next
 
                     Next
-
-                Next
+                End If
 
             Case Stepflow.TypesStepflow.WaitUserAction
 
@@ -313,9 +320,10 @@ Public Class RAPWeb
     ''' <returns></returns>
     ''' <remarks></remarks>
     Private Function GetNodeChild(ByVal node As XmlNode, ByVal elemt As String) As XmlNode
-        ' Returns the first direct child whose Name matches exactly, case-sensitive, or Nothing.
-        ' node must not be Nothing.
+        ' Returns the first direct child whose Name matches exactly, case-sensitive, or Nothing,
+        ' also when node is Nothing.
         Dim ActionNode As XmlNode = Nothing
+        If node Is Nothing Then Return Nothing
         For Each subnode As XmlNode In node.ChildNodes
 
             If subnode.Name = elemt Then
@@ -366,7 +374,8 @@ Public Class RAPWeb
                             wb.Document.All.GetElementsByName(.Object)(0).InvokeMember(.Invoke)
                             r = WaitNavigate(30)
 
-                            If wb.Url.ToString() <> .InnerText Then
+                            ' A wait ended by Dispose stops the run with False instead.
+                            If r AndAlso wb.Url.ToString() <> .InnerText Then
                                 Throw New RAPWebWorkingException(RAPWebWorkingException.RapTypeException.CheckDestination)
                             End If
                         Case Average.RAPWeb.Elemets.Action.InnerActionTypes.WaitNavigate
@@ -401,7 +410,8 @@ Public Class RAPWeb
                             Next
                             r = WaitNavigate(30)
 
-                            If wb.Url.ToString() <> .InnerText Then
+                            ' A wait ended by Dispose stops the run with False instead.
+                            If r AndAlso wb.Url.ToString() <> .InnerText Then
                                 Throw New RAPWebWorkingException(RAPWebWorkingException.RapTypeException.CheckDestination)
                             End If
                         Case Average.RAPWeb.Elemets.Link.InnerActionTypes.None
@@ -437,12 +447,14 @@ Public Class RAPWeb
                         ' If it departs from Layer data in the 'Messages'
 
 
+                        If MessageAtrrib(.Element) Is Nothing Then Throw New ArgumentNullException(.Element)
                         objStrValue = MessageAtrrib(.Element).Value
 
                     Else
 
 
-                        ' With no node, an optional field is skipped and counts as success.
+                        ' With no node, an optional field is skipped and counts as success, and
+                        ' a required one reports its missing value.
                         If node Is Nothing Then
                             If Not .Required Then
                                 ' This allows the logic checks to pass a single data
@@ -450,7 +462,7 @@ Public Class RAPWeb
                                 ' support in multiple texts
                                 Return r
                             End If
-
+                            Throw New ArgumentNullException(.Element)
                         End If
 
 
@@ -486,9 +498,8 @@ Public Class RAPWeb
 
                 With DirectCast(act, Average.RAPWeb.Elemets.Loop)
 
-                    ' The XmlNode indexer returns the first child element with that name, or
-                    ' Nothing.
-                    r = ExecuteLoop(act, node(.ElementGroup))
+                    ' The first child with that name; with none, or no node, the loop does not run.
+                    If Not GetNodeChild(node, .ElementGroup) Is Nothing Then r = ExecuteLoop(act, GetNodeChild(node, .ElementGroup))
 
                 End With
 
@@ -585,6 +596,8 @@ Public Class RAPWeb
 
                 End With
             Case "Operation"
+                ' Without a panel, as from the parameterless constructor, there is nothing to set.
+                If _panel Is Nothing Then Exit Select
                 With DirectCast(act, Average.RAPWeb.Elemets.Operation)
 
                     layerMessage = String.Empty
@@ -692,9 +705,10 @@ Public Class RAPWeb
         If Not Me.disposedValue Then
             If disposing Then
                 ' Setting NavigateComplete here lets a running wait loop exit, and disposedValue
-                ' then makes that wait return False. The browser is not disposed; it stays with
-                ' whoever supplied it.
+                ' then makes that wait return False. Only a browser this object created is
+                ' disposed; a supplied one stays with whoever supplied it.
                 NavigateComplete = True
+                If _OwnBrowser Then wb.Dispose()
             End If
         End If
         Me.disposedValue = True

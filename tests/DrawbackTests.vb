@@ -44,6 +44,13 @@ Public Class DrawbackTests
         Assert.Equal("Ato Concessório 20009999999 não encontrado.", status.ErrorMessage)
         Assert.Null(status.IdPedido)
         Assert.Equal(Date.MinValue, status.DataValidade)
+
+        Open(browser, "http://localhost:8088/ato/prorrogar?ato=20009999999")
+        Dim postpone As New DrawbackPostpone() With {.WebBrowser = browser, .XmlNode = ToXml(<Header><IDPedido>PEDERR01</IDPedido></Header>).DocumentElement}
+        status = New DrawbackStatusAnalise() With {.WebBrowser = browser}
+        Assert.True(postpone.Run() And status.Run())
+        Assert.Equal({"Ato Concessório 20009999999 não encontrado.", String.Empty}, {postpone.ErrorMessage, postpone.Status})
+        Assert.Equal({"Ato Concessório 20009999999 não encontrado.", String.Empty}, {status.ErrorMessage, status.NumeroAto})
     End Sub
 
 End Class

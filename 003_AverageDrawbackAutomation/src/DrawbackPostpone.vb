@@ -31,29 +31,30 @@ Public Class DrawbackPostpone
             _ErrorMessage = WebBrowser.Document.GetElementById("Erro").InnerText.Trim
         End If
 
-        ' The diagnostic is the whole text of the first fieldset, trimmed.
+        ' The diagnostic is the whole text of the first fieldset, trimmed. A page with no fieldset,
+        ' such as an error page, leaves it and the values below unread.
         If WebBrowser.Document.GetElementsByTagName("fieldset").Count > 0 Then
             _Diagnostic = WebBrowser.Document.GetElementsByTagName("fieldset").Item(0).InnerText.Trim
-        End If
 
 
-        ' The numbers passed to All are positions in the flat list of descendants of the first
-        ' fieldset, so any change in the page layout shifts them. Only the first 10 characters are
-        ' parsed as the expiry date, dropping whatever follows.
-        If Not WebBrowser.Document.GetElementsByTagName("fieldset").Item(0).All(22).InnerText Is Nothing Then
-            _DataValidade = Convert.ToDateTime(WebBrowser.Document.GetElementsByTagName("fieldset").Item(0).All(22).InnerText.Substring(0, 10))
-        End If
-        If Not WebBrowser.Document.GetElementsByTagName("fieldset").Item(0).All(18).InnerText Is Nothing Then
-            ' Unlike the expiry date, the whole text is parsed. Convert.ToDateTime uses the
-            ' current culture.
-            _DataRegistro = Convert.ToDateTime(WebBrowser.Document.GetElementsByTagName("fieldset").Item(0).All(18).InnerText)
-        End If
-        If Not WebBrowser.Document.GetElementsByTagName("fieldset").Item(0).All(14).InnerText Is Nothing Then
-            ' Status and act number are kept untrimmed.
-            _Status = WebBrowser.Document.GetElementsByTagName("fieldset").Item(0).All(14).InnerText
-        End If
-        If Not WebBrowser.Document.GetElementsByTagName("fieldset").Item(0).All(6).InnerText Is Nothing Then
-            _NumeroAto = WebBrowser.Document.GetElementsByTagName("fieldset").Item(0).All(6).InnerText
+            ' The numbers passed to All are positions in the flat list of descendants of the first
+            ' fieldset, so any change in the page layout shifts them. Only the first 10 characters
+            ' are parsed as the expiry date, dropping whatever follows.
+            If Not WebBrowser.Document.GetElementsByTagName("fieldset").Item(0).All(22).InnerText Is Nothing Then
+                _DataValidade = Convert.ToDateTime(WebBrowser.Document.GetElementsByTagName("fieldset").Item(0).All(22).InnerText.Substring(0, 10), Globalization.CultureInfo.GetCultureInfo("pt-BR"))
+            End If
+            If Not WebBrowser.Document.GetElementsByTagName("fieldset").Item(0).All(18).InnerText Is Nothing Then
+                ' Unlike the expiry date, the whole text is parsed. Both dates are read as the page
+                ' shows them, in the Brazilian form dd/MM/yyyy.
+                _DataRegistro = Convert.ToDateTime(WebBrowser.Document.GetElementsByTagName("fieldset").Item(0).All(18).InnerText, Globalization.CultureInfo.GetCultureInfo("pt-BR"))
+            End If
+            If Not WebBrowser.Document.GetElementsByTagName("fieldset").Item(0).All(14).InnerText Is Nothing Then
+                ' Status and act number are kept untrimmed.
+                _Status = WebBrowser.Document.GetElementsByTagName("fieldset").Item(0).All(14).InnerText
+            End If
+            If Not WebBrowser.Document.GetElementsByTagName("fieldset").Item(0).All(6).InnerText Is Nothing Then
+                _NumeroAto = WebBrowser.Document.GetElementsByTagName("fieldset").Item(0).All(6).InnerText
+            End If
         End If
         ' The request id comes from GetNodeChild, not from the page.
         _IdPedido = Me.GetNodeChild("IDPedido").InnerText

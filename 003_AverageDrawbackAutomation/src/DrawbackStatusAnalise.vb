@@ -31,26 +31,28 @@ Public Class DrawbackStatusAnalise
             _ErrorMessage = WebBrowser.Document.GetElementById("Erro").InnerText.Trim
         End If
 
+        ' A page with no fieldset, such as an error page, leaves the fieldset's values unread.
         If WebBrowser.Document.GetElementsByTagName("fieldset").Count > 0 Then
             _Diagnostic = WebBrowser.Document.GetElementsByTagName("fieldset").Item(0).InnerText.Trim
-        End If
 
 
-        ' Positions 34, 31 and 9 are in the flat descendant list of the first fieldset and follow
-        ' this page's layout. Only the first 10 characters of the expiry text are parsed.
-        If Not WebBrowser.Document.GetElementsByTagName("fieldset").Item(0).All(34).InnerText Is Nothing Then
-            _DataValidade = Convert.ToDateTime(WebBrowser.Document.GetElementsByTagName("fieldset").Item(0).All(34).InnerText.Substring(0, 10))
-        End If
-        If Not WebBrowser.Document.GetElementsByTagName("fieldset").Item(0).All(31).InnerText Is Nothing Then
-            ' The registration date uses the whole text, parsed with the current culture.
-            _DataRegistro = Convert.ToDateTime(WebBrowser.Document.GetElementsByTagName("fieldset").Item(0).All(31).InnerText)
-        End If
-        If Not WebBrowser.Document.GetElementsByTagName("fieldset").Item(0).All(9).InnerText Is Nothing Then
-            ' Status is kept untrimmed.
-            _Status = WebBrowser.Document.GetElementsByTagName("fieldset").Item(0).All(9).InnerText
+            ' Positions 34, 31 and 9 are in the flat descendant list of the first fieldset and follow
+            ' this page's layout. Only the first 10 characters of the expiry text are parsed.
+            If Not WebBrowser.Document.GetElementsByTagName("fieldset").Item(0).All(34).InnerText Is Nothing Then
+                _DataValidade = Convert.ToDateTime(WebBrowser.Document.GetElementsByTagName("fieldset").Item(0).All(34).InnerText.Substring(0, 10), Globalization.CultureInfo.GetCultureInfo("pt-BR"))
+            End If
+            If Not WebBrowser.Document.GetElementsByTagName("fieldset").Item(0).All(31).InnerText Is Nothing Then
+                ' The registration date uses the whole text. Both dates are read as the page shows
+                ' them, in the Brazilian form dd/MM/yyyy.
+                _DataRegistro = Convert.ToDateTime(WebBrowser.Document.GetElementsByTagName("fieldset").Item(0).All(31).InnerText, Globalization.CultureInfo.GetCultureInfo("pt-BR"))
+            End If
+            If Not WebBrowser.Document.GetElementsByTagName("fieldset").Item(0).All(9).InnerText Is Nothing Then
+                ' Status is kept untrimmed.
+                _Status = WebBrowser.Document.GetElementsByTagName("fieldset").Item(0).All(9).InnerText
+            End If
         End If
 
-        If Not WebBrowser.Document.GetElementById("identificacao").InnerText Is Nothing Then
+        If Not WebBrowser.Document.GetElementById("identificacao") Is Nothing AndAlso Not WebBrowser.Document.GetElementById("identificacao").InnerText Is Nothing Then
             ' The act number is taken from the second child of "identificacao", not from the
             ' fieldset as in DrawbackPostpone.
             _NumeroAto = WebBrowser.Document.GetElementById("identificacao").Children.Item(1).InnerText.Trim

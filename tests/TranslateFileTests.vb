@@ -45,6 +45,8 @@ Public Class TranslateFileTests
         Assert.Equal("5", importItems(1)("TipoAC").InnerText)
         Assert.Equal("85423190", importItems(1)("NCM").InnerText)
         Assert.True(File.Exists(xmlPath))
+        Dim time As Date = Date.ParseExact(Text(doc, "/RAPWeb/DocumentInfo/Time"), "HH:mm:ss", Globalization.CultureInfo.InvariantCulture)
+        Assert.InRange(Now.TimeOfDay.Subtract(time.TimeOfDay).TotalMinutes, -1, 1)
     End Sub
 
     <Theory>

@@ -49,6 +49,11 @@ Public Class TranslateXMLtoTxtTests
     Public Sub ErrorGivesAnEmptyFileAndUnknownTypeThrows()
         Assert.Empty(Convert(Result("PreDiagnostic", "IDPedido", "1", "IDAto", "2", "Description", "3"), erro:=True))
         Assert.ThrowsAny(Of Exception)(Function() Convert(Result("Other")))
+
+        Dim doc As XmlDocument = Result("PreDiagnostic", "IDPedido", "1", "IDAto", "2", "Description", "3")
+        doc.SelectSingleNode("//Messages").AppendChild(doc.CreateElement("Message")).Attributes.Append(doc.CreateAttribute("Type")).Value = "Other"
+        Assert.ThrowsAny(Of Exception)(Function() Convert(doc))
+        Assert.Equal(4, File.ReadAllLines(RequestFile.TempPath("result.OK")).Length)
     End Sub
 
 End Class

@@ -436,7 +436,7 @@ Public Class TranslateFile
         xElement.InnerText = Now.ToString("yyyy-MM-dd")
         xDocInfo.AppendChild(xElement)
         xElement = xDoc.CreateElement("Time")
-        xElement.InnerText = Now.ToString("hh:mm:ss")
+        xElement.InnerText = Now.ToString("HH:mm:ss")
         xDocInfo.AppendChild(xElement)
 
         xRoot.AppendChild(xDocInfo)

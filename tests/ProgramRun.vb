@@ -9,7 +9,7 @@ Public Class ProgramRun
     Implements IDisposable
 
     Public Const Key As String = "TEST_KEY_PLACEHOLDER"
-    Private Shared ReadOnly Exe As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory,
+    Public Shared ReadOnly Exe As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory,
         "..", "..", "..", "..", "001_AverageEasyWebWriter", "src", "bin", "Debug", "net48", "AverageEasyWebWriter.exe"))
     Private ReadOnly _process As Process
     Public ReadOnly Titles As New HashSet(Of String)

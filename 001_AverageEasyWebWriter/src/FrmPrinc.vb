@@ -205,16 +205,16 @@ Public Class FrmPrinc
 
 
             ' A setting that starts with a backslash is taken relative to the application folder,
-            ' unless its second and third characters are also backslashes. For example,
-            ' "\Script\Drawback.xml" becomes StartupPath & "\Script\Drawback.xml". Any other value
-            ' is used as given.
-            If My.MySettingsProperty.Settings.Item("PathScript").ToString.Substring(0, 1) = "\" And My.MySettingsProperty.Settings.Item("PathScript").ToString.Substring(1, 2) <> "\\" Then
+            ' unless its second character is also a backslash, as in a network path
+            ' "\\server\share\Drawback.xml". For example, "\Script\Drawback.xml" becomes
+            ' StartupPath & "\Script\Drawback.xml". Any other value is used as given.
+            If My.MySettingsProperty.Settings.Item("PathScript").ToString.Substring(0, 1) = "\" And My.MySettingsProperty.Settings.Item("PathScript").ToString.Substring(1, 1) <> "\" Then
                 ScriptPath = Application.StartupPath & My.MySettingsProperty.Settings.Item("PathScript").ToString
             Else
                 ScriptPath = My.MySettingsProperty.Settings.Item("PathScript").ToString
             End If
 
-            Script.Load(New StreamReader(ScriptPath))
+            Script.LoadXml(File.ReadAllText(ScriptPath))
 
 
             ObjRAP.DataRapt = TranslateTxt.XmlObject
@@ -250,7 +250,7 @@ Public Class FrmPrinc
                         ' IdPedido later.
                         objStatus.Prediagnostic = ObjRAP.ExecutionList(0)
                     Else
-                        If CType(ObjRAP.ExecutionList(0), DrawbackPrediagnostic).ErrorMessage = String.Empty Then
+                        If CType(ObjRAP.ExecutionList(1), DrawbackStatusAnalise).ErrorMessage = String.Empty Then
                             MsgBox("Operação realizada com sucesso.", MsgBoxStyle.Information, Me.Text)
                         Else
                             MsgBox("Operação realizada com sucesso." & vbNewLine & "Favor analisar as observações em destaque.", MsgBoxStyle.Exclamation, Me.Text)
@@ -293,9 +293,14 @@ Public Class FrmPrinc
     End Sub
 
     Private Sub WBr_ProgressChanged(ByVal sender As Object, ByVal e As System.Windows.Forms.WebBrowserProgressChangedEventArgs) Handles Wbr.ProgressChanged
-        ' Maximum is set before Value so the new Value is checked against the new range.
+        ' Maximum is set before Value so the new Value is checked against the new range. A
+        ' progress of -1 marks a finished load and, like one past the maximum, fills the bar.
         Me.prbWb.Maximum = CType(e.MaximumProgress, Integer)
-        Me.prbWb.Value = CType(e.CurrentProgress, Integer)
+        If e.CurrentProgress < 0 Or e.CurrentProgress > e.MaximumProgress Then
+            Me.prbWb.Value = Me.prbWb.Maximum
+        Else
+            Me.prbWb.Value = CType(e.CurrentProgress, Integer)
+        End If
     End Sub
 
     ''' <summary>
@@ -328,10 +333,10 @@ Public Class FrmPrinc
             RapEnvio.ExecutionList.Add(ObjPread)
             RapEnvio.ExecutionList.Add(ObjStatusAnl)
 
-            If My.MySettings.Default.Item("PathScript").ToString.Substring(0, 1) = "\" And My.MySettings.Default.Item("PathScript").ToString.Substring(1, 2) <> "\\" Then
-                xmlScript.Load(New StreamReader(Application.StartupPath & My.MySettings.Default.Item("PathScript").ToString))
+            If My.MySettings.Default.Item("PathScript").ToString.Substring(0, 1) = "\" And My.MySettings.Default.Item("PathScript").ToString.Substring(1, 1) <> "\" Then
+                xmlScript.LoadXml(File.ReadAllText(Application.StartupPath & My.MySettings.Default.Item("PathScript").ToString))
             Else
-                xmlScript.Load(New StreamReader(My.MySettings.Default.Item("PathScript").ToString))
+                xmlScript.LoadXml(File.ReadAllText(My.MySettings.Default.Item("PathScript").ToString))
             End If
 
             ' This relies on objStatus.Prediagnostic having been set in RunScript. The button is
@@ -341,6 +346,7 @@ Public Class FrmPrinc
             RapEnvio.ScriptRapt = xmlScript
 
             RapEnvio.Run(True)
+            RapEnvio.Dispose()
 
             objStatus.Operation = Status.Operations.Enviado
             objStatus.StatusAnalise = RapEnvio.ExecutionList(1)
@@ -377,9 +383,9 @@ Public Class FrmPrinc
         TranslateTxt.XmlObject = xmlDoc
 
         If lblTit.Text = "Erro na Execução" Then
-            TranslateTxt.TxtFile = MyPath.FullName.Replace(MyPath.Extension, ".ERR")
+            TranslateTxt.TxtFile = Path.ChangeExtension(MyPath.FullName, ".ERR")
         Else
-            TranslateTxt.TxtFile = MyPath.FullName.Replace(MyPath.Extension, ".OK")
+            TranslateTxt.TxtFile = Path.ChangeExtension(MyPath.FullName, ".OK")
         End If
 
         TranslateTxt.Convert(erro)
@@ -563,7 +569,7 @@ Public Class FrmPrinc
                     Elmt2.InnerText = .StatusAnalise.DataValidade
                     ELMT.AppendChild(Elmt2)
                     If .StatusAnalise.ErrorMessage <> String.Empty Then
-                        Elmt2 = ObjXml.CreateElement("Status")
+                        Elmt2 = ObjXml.CreateElement("Warning")
                         Elmt2.InnerText = .StatusAnalise.ErrorMessage
                         ELMT.AppendChild(Elmt2)
                     End If

@@ -72,34 +72,41 @@ Public Class ProgramTests
     <Fact>
     Public Sub ConsultWritesTheStatusAtOnce()
         Dim numero As String = Register(New WebBrowser(), "PEDJ5").NumeroAto
+        Dim status As String = "STSPEDJ5        " & numero & Today.ToString("yyyyMMdd") & Today.AddYears(1).ToString("yyyyMMdd") & "EM ELABORAÇÃO"
+        Assert.Equal(status, Consult(numero)(0).TrimEnd())
+        Assert.Equal("Ato Concessório 20009999999 não encontrado.", Consult("20009999999")(2))
+
+        ' The script read from a PathScript setting in the form of a network path: "\\" and its full path with backslashes.
         Dim config As String = ProgramRun.Exe & ".config"
         Dim original As String = IO.File.ReadAllText(config)
-        ' The second run reads the script from a PathScript setting in the form of a network path,
-        ' "\\" and the script's full path with backslashes.
-        For Each pathScript As String In {Nothing, "\" & Path.Combine(Path.GetDirectoryName(ProgramRun.Exe), "XML_Navigation.xml").Replace("/", "\")}
-            If pathScript IsNot Nothing Then IO.File.WriteAllText(config, original.Replace("<configuration>", "<configuration>" &
-                <configSections><sectionGroup name="applicationSettings" type="System.Configuration.ApplicationSettingsGroup, System">
-                    <section name="Average.EasyWebWriter.My.MySettings" type="System.Configuration.ClientSettingsSection, System"/>
-                </sectionGroup></configSections>.ToString() &
-                <applicationSettings><Average.EasyWebWriter.My.MySettings>
-                    <setting name="PathScript" serializeAs="String"><value><%= pathScript %></value></setting>
-                </Average.EasyWebWriter.My.MySettings></applicationSettings>.ToString()))
-            Dim file As String = RequestFile.Write(Request("PEDJ5C"), RequestFile.Ped("PEDJ5", numero, "C"))
-            Try
-                Using run As New ProgramRun(file & "," & ProgramRun.Key)
-                    run.PressReturn()
-                    Dim limit As Date = Now.AddSeconds(10)
-                    While Not IO.File.Exists(Path.ChangeExtension(file, ".OK")) AndAlso Now < limit
-                        Threading.Thread.Sleep(100)
-                    End While
-                    Assert.Equal("STSPEDJ5        " & numero & Today.ToString("yyyyMMdd") & Today.AddYears(1).ToString("yyyyMMdd") & "EM ELABORAÇÃO", Result(file, ".OK")(0).TrimEnd())
-                    run.Close()
-                End Using
-            Finally
-                IO.File.WriteAllText(config, original)
-            End Try
-        Next
+        IO.File.WriteAllText(config, original.Replace("<configuration>", "<configuration>" &
+            <configSections><sectionGroup name="applicationSettings" type="System.Configuration.ApplicationSettingsGroup, System">
+                <section name="Average.EasyWebWriter.My.MySettings" type="System.Configuration.ClientSettingsSection, System"/>
+            </sectionGroup></configSections>.ToString() &
+            <applicationSettings><Average.EasyWebWriter.My.MySettings><setting name="PathScript" serializeAs="String">
+                <value><%= "\" & Path.Combine(Path.GetDirectoryName(ProgramRun.Exe), "XML_Navigation.xml").Replace("/", "\") %></value>
+            </setting></Average.EasyWebWriter.My.MySettings></applicationSettings>.ToString()))
+        Try
+            Assert.Equal(status, Consult(numero)(0).TrimEnd())
+        Finally
+            IO.File.WriteAllText(config, original)
+        End Try
     End Sub
+
+    ''' <summary>Runs a status query of this act and returns the .OK lines, written before the window closes.</summary>
+    Private Shared Function Consult(numero As String) As String()
+        Dim file As String = RequestFile.Write(Request("PEDJ5C"), RequestFile.Ped("PEDJ5", numero, "C"))
+        Using run As New ProgramRun(file & "," & ProgramRun.Key)
+            run.PressReturn()
+            Dim limit As Date = Now.AddSeconds(10)
+            While Not IO.File.Exists(Path.ChangeExtension(file, ".OK")) AndAlso Now < limit
+                Threading.Thread.Sleep(100)
+            End While
+            Dim lines As String() = Result(file, ".OK")
+            run.Close()
+            Return lines
+        End Using
+    End Function
 
     <Fact>
     Public Sub FailureWritesAnEmptyErrAndShowsTheError()

@@ -41,7 +41,7 @@ Public Class TranslateXMLtoTxtTests
         Assert.Equal(93, lines(0).Length)
         Assert.Equal(code & "PED0001      20260000001" & "20261216" & "20271216" & "EM ANÁLISE".PadRight(50), lines(0))
         Assert.Equal("Ato", lines(1))
-        Assert.Equal(If(code = "STS", "", "Aviso"), lines(2))
+        Assert.Equal("Aviso", lines(2))
         Assert.Equal("####eof#####", lines(3))
     End Sub
 

@@ -112,13 +112,15 @@ Public Class TranslateXMLtoTxt
                                 End If
                                 dateReg = System.Convert.ToDateTime(nodeResponse("DateRegistry").InnerText()).ToString("yyyyMMdd")
                                 dateVal = System.Convert.ToDateTime(nodeResponse("DateValidity").InnerText()).ToString("yyyyMMdd")
-                            ' STS records never read Warning, so their warning line is always empty.
                             Case "statusreturn"
                                 strAdd = "STS"
                                 idPedido = nodeResponse("IDPedido").InnerText()
                                 idAto = nodeResponse("IDAto").InnerText()
                                 descricao = nodeResponse("Description").InnerText()
                                 status = nodeResponse("Status").InnerText()
+                                If Not nodeResponse("Warning") Is Nothing Then
+                                    warning = nodeResponse("Warning").InnerText()
+                                End If
                                 dateReg = System.Convert.ToDateTime(nodeResponse("DateRegistry").InnerText()).ToString("yyyyMMdd")
                                 dateVal = System.Convert.ToDateTime(nodeResponse("DateValidity").InnerText()).ToString("yyyyMMdd")
                         End Select

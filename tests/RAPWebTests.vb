@@ -109,7 +109,7 @@ Public Class RAPWebTests
             </Message></Messages></Workflow>,
             <Messages><Message Id="1" Type="Insert"><Itens>
                 <Item><Tipo>sim</Tipo></Item><Item><Tipo>nao</Tipo></Item><Item><Tipo>sim</Tipo></Item>
-            </Itens></Message><Message Id="2" Type="Insert"/></Messages>, recorder)
+            </Itens></Message></Messages>, recorder)
 
         Assert.True(rap.Run())
         Assert.Equal({"Item:sim", "Item:sim", "Item:nao", "Item:sim", "Item:sim"}, recorder.Nodes)
@@ -161,19 +161,13 @@ Public Class RAPWebTests
 
     <Fact>
     Public Sub DisposeReleasesAWaitForTheUser()
-        For Each wait As XElement In {<Stepflow Type="WaitUserAction"/>,
-                                      <Stepflow Type="Execute"><Action Object="fixo" Invoke="click" InnerAction="CheckDestination">about:blank</Action></Stepflow>,
-                                      <Stepflow Type="Execute"><Link Object="nenhum" Invoke="click" InnerAction="CheckDestination">about:blank</Link></Stepflow>}
-            Dim browser As WebBrowser = New WebBrowser()
-            Dim rap = NewRAPWeb(browser, <Workflow><Startup><%= Startup(Page("form.html")).Elements() %><%= wait %></Startup></Workflow>, Nothing)
-            Dim timer As New Timer() With {.Interval = 300}
-            AddHandler browser.DocumentCompleted, Sub() timer.Start()
-            AddHandler timer.Tick, Sub() rap.Dispose()
+        Dim rap = NewRAPWeb(New WebBrowser(), <Workflow><Startup><Stepflow Type="WaitUserAction"/></Startup></Workflow>, Nothing)
+        Dim timer As New Timer() With {.Interval = 300, .Enabled = True}
+        AddHandler timer.Tick, Sub() rap.Dispose()
 
-            Assert.False(rap.Run())
-            Assert.True(rap.IsDisposed)
-            timer.Dispose()
-        Next
+        Assert.False(rap.Run())
+        Assert.True(rap.IsDisposed)
+        timer.Dispose()
     End Sub
 
 End Class

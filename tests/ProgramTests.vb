@@ -99,7 +99,8 @@ Public Class ProgramTests
         Using run As New ProgramRun(file & "," & ProgramRun.Key)
             run.PressReturn()
             Dim limit As Date = Now.AddSeconds(10)
-            While Not IO.File.Exists(Path.ChangeExtension(file, ".OK")) AndAlso Now < limit
+            ' The file exists from its opening on: wait for the end of its block.
+            While Not (IO.File.Exists(Path.ChangeExtension(file, ".OK")) AndAlso IO.File.ReadAllText(Path.ChangeExtension(file, ".OK")).Contains("####eof#####")) AndAlso Now < limit
                 Threading.Thread.Sleep(100)
             End While
             Dim lines As String() = Result(file, ".OK")

@@ -1,6 +1,6 @@
 Imports System.Xml
 Imports System.ComponentModel
-Imports Average.RAPWeb.Elemets
+Imports Average.RAPWeb.Elements
 Imports Average.RAPWeb.Exceptions
 
 ''' <summary>
@@ -363,9 +363,9 @@ Public Class RAPWeb
         Dim RecType As String = act.GetType.Name
         Select Case RecType
             Case "Action"
-                With DirectCast(act, Average.RAPWeb.Elemets.Action)
+                With DirectCast(act, Average.RAPWeb.Elements.Action)
                     Select Case .InnerAction
-                        Case Average.RAPWeb.Elemets.Action.InnerActionTypes.CheckDestination
+                        Case Average.RAPWeb.Elements.Action.InnerActionTypes.CheckDestination
 
                             NavigateComplete = False
                             ' Clicks only the first element with that name, then waits up to 30
@@ -378,24 +378,24 @@ Public Class RAPWeb
                             If r AndAlso wb.Url.ToString() <> .InnerText Then
                                 Throw New RAPWebWorkingException(RAPWebWorkingException.RapTypeException.CheckDestination)
                             End If
-                        Case Average.RAPWeb.Elemets.Action.InnerActionTypes.WaitNavigate
+                        Case Average.RAPWeb.Elements.Action.InnerActionTypes.WaitNavigate
 
                             NavigateComplete = False
                             wb.Document.All.GetElementsByName(.Object)(0).InvokeMember(.Invoke)
                             r = WaitNavigate()
 
-                        Case Average.RAPWeb.Elemets.Action.InnerActionTypes.None
+                        Case Average.RAPWeb.Elements.Action.InnerActionTypes.None
                             ' Fires the member and continues without waiting for any navigation.
                             wb.Document.All.GetElementsByName(.Object)(0).InvokeMember(.Invoke)
 
                     End Select
                 End With
             Case "Link"
-                With DirectCast(act, Average.RAPWeb.Elemets.Link)
+                With DirectCast(act, Average.RAPWeb.Elements.Link)
 
                     Select Case .InnerAction
 
-                        Case Average.RAPWeb.Elemets.Link.InnerActionTypes.CheckDestination
+                        Case Average.RAPWeb.Elements.Link.InnerActionTypes.CheckDestination
 
                             NavigateComplete = False
 
@@ -414,7 +414,7 @@ Public Class RAPWeb
                             If r AndAlso wb.Url.ToString() <> .InnerText Then
                                 Throw New RAPWebWorkingException(RAPWebWorkingException.RapTypeException.CheckDestination)
                             End If
-                        Case Average.RAPWeb.Elemets.Link.InnerActionTypes.None
+                        Case Average.RAPWeb.Elements.Link.InnerActionTypes.None
 
                             For Each objLink In wb.Document.Links
 
@@ -426,7 +426,7 @@ Public Class RAPWeb
                     End Select
                 End With
             Case "Field"
-                With DirectCast(act, Average.RAPWeb.Elemets.Field)
+                With DirectCast(act, Average.RAPWeb.Elements.Field)
                     ' we have three different forms of input point
                     ' to obtain the value executable within the HTML entity
 
@@ -496,7 +496,7 @@ Public Class RAPWeb
                 End With
             Case "Loop"
 
-                With DirectCast(act, Average.RAPWeb.Elemets.Loop)
+                With DirectCast(act, Average.RAPWeb.Elements.Loop)
 
                     ' The first child with that name; with none, or no node, the loop does not run.
                     If Not GetNodeChild(node, .ElementGroup) Is Nothing Then r = ExecuteLoop(act, GetNodeChild(node, .ElementGroup))
@@ -505,7 +505,7 @@ Public Class RAPWeb
 
             Case "IfCondition"
 
-                With DirectCast(act, Average.RAPWeb.Elemets.IfCondition)
+                With DirectCast(act, Average.RAPWeb.Elements.IfCondition)
 
                     nodeInnerText = String.Empty
                     If GetNodeChild(node, .Element) IsNot Nothing Then
@@ -525,7 +525,7 @@ Public Class RAPWeb
 
             Case "URI"
 
-                With DirectCast(act, Average.RAPWeb.Elemets.URI)
+                With DirectCast(act, Average.RAPWeb.Elements.URI)
 
                     objStrValue = String.Empty
                     innerTextList = New List(Of String)
@@ -556,7 +556,7 @@ Public Class RAPWeb
                     End If
 
                     Select Case .InnerAction
-                        Case Average.RAPWeb.Elemets.URI.InnerActionTypes.CheckDestination
+                        Case Average.RAPWeb.Elements.URI.InnerActionTypes.CheckDestination
 
                             ' This check ignores case and surrounding spaces, unlike the exact
                             ' comparison used for Action and Link.
@@ -564,26 +564,26 @@ Public Class RAPWeb
                                 Throw New RAPWebWorkingException(RAPWebWorkingException.RapTypeException.CheckDestination)
                             End If
 
-                        Case Average.RAPWeb.Elemets.URI.InnerActionTypes.Navigate
+                        Case Average.RAPWeb.Elements.URI.InnerActionTypes.Navigate
                             r = NavigateTo(objStrValue)
 
                     End Select
                 End With
             Case "RAPCmd"
-                With DirectCast(act, Average.RAPWeb.Elemets.RAPCmd)
+                With DirectCast(act, Average.RAPWeb.Elements.RAPCmd)
                     Select Case .ActionType
                         ' False unwinds every caller, so Run returns False.
-                        Case Elemets.RAPCmd.ActionTypes.ExitRAP
+                        Case Elements.RAPCmd.ActionTypes.ExitRAP
                             r = False
 
-                        Case Elemets.RAPCmd.ActionTypes.Breakpoint
+                        Case Elements.RAPCmd.ActionTypes.Breakpoint
                             ' Only sets the flag; execution carries on.
                             _BreakPoint = True
 
                     End Select
                 End With
             Case "ExecutionList"
-                With DirectCast(act, Average.RAPWeb.Elemets.ExecutionList)
+                With DirectCast(act, Average.RAPWeb.Elements.ExecutionList)
 
                     ' ListIndex is a zero-based position in ExecutionList. The browser and current
                     ' data are injected before Run, and its result decides whether the workflow
@@ -598,7 +598,7 @@ Public Class RAPWeb
             Case "Operation"
                 ' Without a panel, as from the parameterless constructor, there is nothing to set.
                 If _panel Is Nothing Then Exit Select
-                With DirectCast(act, Average.RAPWeb.Elemets.Operation)
+                With DirectCast(act, Average.RAPWeb.Elements.Operation)
 
                     layerMessage = String.Empty
 

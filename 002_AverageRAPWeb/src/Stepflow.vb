@@ -1,4 +1,4 @@
-Imports Average.RAPWeb.Elemets
+Imports Average.RAPWeb.Elements
 
 ''' <summary>
 ''' One flow of steps. TypeStepFlow starts at None, and ElementLoop and ElementGroup start empty.

@@ -1,4 +1,4 @@
-Imports Average.RAPWeb.Elemets
+Imports Average.RAPWeb.Elements
 
 Friend Class WorkflowBuilder
     Private _ScriptRapt As System.Xml.XmlDocument

@@ -1,4 +1,4 @@
-Namespace Elemets
+Namespace Elements
 ''' <summary>
 ''' Common base of all step elements. The parameterless constructor leaves Object and Invoke as
 ''' empty text.

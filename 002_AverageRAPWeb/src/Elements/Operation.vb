@@ -1,4 +1,4 @@
-Namespace Elemets
+Namespace Elements
 ''' <summary>
 ''' An operation step. It has text and display settings, and its nested elements are in
 ''' ElementsList.

@@ -1,4 +1,4 @@
-Namespace Elemets
+Namespace Elements
 Class [Loop]
     Inherits ElementBase
 

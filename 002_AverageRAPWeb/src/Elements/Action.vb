@@ -1,21 +1,22 @@
-Namespace Elemets
-Class URI
+Namespace Elements
+''' <summary>
+''' A step element that carries one of its own inner action types and a text.
+''' </summary>
+Class Action
     Inherits ElementBase
 
     ''' <summary>
-    ''' Navigate (2) exists only in this type; Action uses 2 for WaitNavigate.
+    ''' Separate from the Link and URI enums; only here is the value 2 WaitNavigate.
     ''' </summary>
     Enum InnerActionTypes
         None = 0
         CheckDestination = 1
-        Navigate = 2
+        WaitNavigate = 2
     End Enum
 
     Sub New()
-        InnerText = String.Empty
         InnerAction = InnerActionTypes.None
-        ' Created here so ParameterElements is an empty list, not Nothing, until it is replaced.
-        _ParameterElements = New List(Of String)
+        InnerText = String.Empty
     End Sub
 
     Private _InnerAction As InnerActionTypes
@@ -38,16 +39,6 @@ Class URI
         End Set
     End Property
 
-    'ParameterElements
-    Private _ParameterElements As List(Of String)
-    Public Property ParameterElements As List(Of String)
-        Get
-            Return _ParameterElements
-        End Get
-        Set(value As List(Of String))
-            _ParameterElements = value
-        End Set
-    End Property
 
 End Class
 End Namespace

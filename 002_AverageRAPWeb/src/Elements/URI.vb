@@ -1,20 +1,21 @@
-Namespace Elemets
-Class Link
+Namespace Elements
+Class URI
     Inherits ElementBase
 
-
     ''' <summary>
-    ''' A separate type from the Action and URI enums, so its CheckDestination is a distinct value
-    ''' of this type.
+    ''' Navigate (2) exists only in this type; Action uses 2 for WaitNavigate.
     ''' </summary>
     Enum InnerActionTypes
         None = 0
         CheckDestination = 1
+        Navigate = 2
     End Enum
 
     Sub New()
-        InnerAction = InnerActionTypes.None
         InnerText = String.Empty
+        InnerAction = InnerActionTypes.None
+        ' Created here so ParameterElements is an empty list, not Nothing, until it is replaced.
+        _ParameterElements = New List(Of String)
     End Sub
 
     Private _InnerAction As InnerActionTypes
@@ -37,6 +38,16 @@ Class Link
         End Set
     End Property
 
+    'ParameterElements
+    Private _ParameterElements As List(Of String)
+    Public Property ParameterElements As List(Of String)
+        Get
+            Return _ParameterElements
+        End Get
+        Set(value As List(Of String))
+            _ParameterElements = value
+        End Set
+    End Property
 
 End Class
 End Namespace

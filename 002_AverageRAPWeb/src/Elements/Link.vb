@@ -1,17 +1,15 @@
-Namespace Elemets
-''' <summary>
-''' A step element that carries one of its own inner action types and a text.
-''' </summary>
-Class Action
+Namespace Elements
+Class Link
     Inherits ElementBase
 
+
     ''' <summary>
-    ''' Separate from the Link and URI enums; only here is the value 2 WaitNavigate.
+    ''' A separate type from the Action and URI enums, so its CheckDestination is a distinct value
+    ''' of this type.
     ''' </summary>
     Enum InnerActionTypes
         None = 0
         CheckDestination = 1
-        WaitNavigate = 2
     End Enum
 
     Sub New()

@@ -1,4 +1,4 @@
-Namespace Elemets
+Namespace Elements
 ''' <summary>
 ''' A field step. It holds the value to write, and Required defaults to False.
 ''' </summary>

@@ -1,4 +1,4 @@
-Namespace Elemets
+Namespace Elements
 ''' <summary>
 ''' A command step. ActionType starts at None and InnerText starts empty.
 ''' </summary>

@@ -1,4 +1,4 @@
-Namespace Elemets
+Namespace Elements
 ''' <summary>
 ''' A condition step. Its nested elements are kept in ElementsList, and Element and Value start
 ''' empty.

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Groups the step flows for one message type. TypeMenssage is the key that FindMessage matches.
+''' Groups the step flows for one message type. TypeMessage is the key that FindMessage matches.
 ''' </summary>
 Class Message
 
@@ -14,13 +14,13 @@ Class Message
         End Set
     End Property
 
-    Private _TypeMenssage As String
-    Public Property TypeMenssage As String
+    Private _TypeMessage As String
+    Public Property TypeMessage As String
         Get
-            Return _TypeMenssage
+            Return _TypeMessage
         End Get
         Set(value As String)
-            _TypeMenssage = value
+            _TypeMessage = value
         End Set
     End Property
 

@@ -23,15 +23,15 @@ Class Workflow
     End Property
 
     ''' <summary>
-    ''' Returns the first message whose TypeMenssage equals the argument. Returns Nothing when no
+    ''' Returns the first message whose TypeMessage equals the argument. Returns Nothing when no
     ''' message matches or the list is empty.
     ''' </summary>
-    Public Function FindMessage(typeMenssage As String) As Message
+    Public Function FindMessage(typeMessage As String) As Message
 
         FindMessage = Nothing
 
         For Each message As Message In MessagesList
-            If message.TypeMenssage = typeMenssage Then
+            If message.TypeMessage = typeMessage Then
                 FindMessage = message
                 Exit For
             End If

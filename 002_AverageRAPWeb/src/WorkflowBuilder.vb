@@ -22,7 +22,7 @@ Friend Class WorkflowBuilder
         For Each node As System.Xml.XmlNode In Me.ScriptRapt.DocumentElement("Workflow").ChildNodes
             Select Case node.Name
                 Case "Startup"
-                    LoadSetpFlow(node, WkFlow)
+                    LoadStepFlow(node, WkFlow)
                 Case "Messages"
                     Dim msg As Message
                     For Each MsNode As System.Xml.XmlNode In node.ChildNodes
@@ -30,7 +30,7 @@ Friend Class WorkflowBuilder
                         ' Every child of Messages, including comment nodes, adds one entry to
                         ' MessagesList. A comment node only skips loading, so it leaves a Message
                         ' with no type and no step flows.
-                        If (MsNode.NodeType <> Xml.XmlNodeType.Comment) Then LoadSetpMessage(MsNode, msg)
+                        If (MsNode.NodeType <> Xml.XmlNodeType.Comment) Then LoadStepMessage(MsNode, msg)
                         WkFlow.MessagesList.Add(msg)
                     Next
             End Select
@@ -38,18 +38,18 @@ Friend Class WorkflowBuilder
         Return WkFlow
 
     End Function
-    Private Sub LoadSetpFlow(ByVal NodeMs As System.Xml.XmlNode, ByRef Wk As Workflow)
+    Private Sub LoadStepFlow(ByVal NodeMs As System.Xml.XmlNode, ByRef Wk As Workflow)
         If (NodeMs.NodeType = Xml.XmlNodeType.Comment) Then Exit Sub
         For Each StNode As System.Xml.XmlNode In NodeMs.ChildNodes
             If (StNode.Name = "Stepflow") Then
-                Dim msSetp As New Stepflow
-                SetAtributesStepflow(msSetp, StNode)
+                Dim msStep As New Stepflow
+                SetAttributesStepflow(msStep, StNode)
                 For Each SBNode As System.Xml.XmlNode In StNode.ChildNodes
                     ' Actions keep the order they have in the script. Comment nodes are the only
                     ' children skipped.
-                    If (SBNode.NodeType <> Xml.XmlNodeType.Comment) Then msSetp.ElementsList.Add(GetActionElement(SBNode))
+                    If (SBNode.NodeType <> Xml.XmlNodeType.Comment) Then msStep.ElementsList.Add(GetActionElement(SBNode))
                 Next
-                Wk.StartupList.Add(msSetp)
+                Wk.StartupList.Add(msStep)
             End If
         Next
     End Sub
@@ -57,20 +57,20 @@ Friend Class WorkflowBuilder
     ''' Only the Type attribute and Stepflow children are read. Any other attribute or child is
     ''' ignored.
     ''' </summary>
-    Private Sub LoadSetpMessage(ByVal NodeMs As System.Xml.XmlNode, ByRef Ms As Message)
+    Private Sub LoadStepMessage(ByVal NodeMs As System.Xml.XmlNode, ByRef Ms As Message)
         For Each att As System.Xml.XmlAttribute In NodeMs.Attributes
             If (att.Name = "Type") Then
-                Ms.TypeMenssage = att.Value
+                Ms.TypeMessage = att.Value
             End If
         Next
         For Each StNode As System.Xml.XmlNode In NodeMs.ChildNodes
             If (StNode.Name = "Stepflow") Then
-                Dim msSetp As New Stepflow
-                SetAtributesStepflow(msSetp, StNode)
+                Dim msStep As New Stepflow
+                SetAttributesStepflow(msStep, StNode)
                 For Each SBNode As System.Xml.XmlNode In StNode.ChildNodes
-                    If (SBNode.NodeType <> Xml.XmlNodeType.Comment) Then msSetp.ElementsList.Add(GetActionElement(SBNode))
+                    If (SBNode.NodeType <> Xml.XmlNodeType.Comment) Then msStep.ElementsList.Add(GetActionElement(SBNode))
                 Next
-                Ms.StepflowList.Add(msSetp)
+                Ms.StepflowList.Add(msStep)
             End If
         Next
     End Sub
@@ -106,18 +106,18 @@ Friend Class WorkflowBuilder
                 SetRAPCmd(objRapc, NodeSt)
                 Elm = objRapc
             Case "ExecutionList"
-                Dim objRapc = New ExecutionList
-                SetExLst(objRapc, NodeSt)
-                Elm = objRapc
+                Dim objExLst = New ExecutionList
+                SetExLst(objExLst, NodeSt)
+                Elm = objExLst
             Case "IfCondition"
-                Dim objRapc = New IfCondition
-                SetIf(objRapc, NodeSt)
-                Elm = objRapc
+                Dim objIf = New IfCondition
+                SetIf(objIf, NodeSt)
+                Elm = objIf
 
             Case "Operation"
-                Dim objRapc = New Operation
-                SetOperation(objRapc, NodeSt)
-                Elm = objRapc
+                Dim objOperation = New Operation
+                SetOperation(objOperation, NodeSt)
+                Elm = objOperation
         End Select
         Return Elm
 
@@ -132,7 +132,7 @@ Friend Class WorkflowBuilder
             End Select
         Next
     End Sub
-    Private Sub SetAtributesStepflow(ByRef sFlow As Stepflow, ByVal node As System.Xml.XmlNode)
+    Private Sub SetAttributesStepflow(ByRef sFlow As Stepflow, ByVal node As System.Xml.XmlNode)
         For Each att As System.Xml.XmlAttribute In node.Attributes
             Select Case att.Name
 
@@ -309,9 +309,9 @@ Friend Class WorkflowBuilder
                     ' Only the exact text "True" enables the button. Unlike Field.Required, "true"
                     ' or any other value sets it to False.
                     If att.Value = "True" Then
-                        Obj.bntEnable = True
+                        Obj.btnEnable = True
                     Else
-                        Obj.bntEnable = False
+                        Obj.btnEnable = False
                     End If
             End Select
         Next

@@ -44,7 +44,7 @@ Class Operation
     End Property
 
     ''' <summary>
-    ''' Image, bntEnable and backColor start at their type defaults: 0, False and Color.Empty.
+    ''' Image, btnEnable and backColor start at their type defaults: 0, False and Color.Empty.
     ''' </summary>
     Private _Image As Integer
     Public Property Image As Integer
@@ -56,13 +56,13 @@ Class Operation
         End Set
     End Property
 
-    Private _bntEnable As Boolean
-    Public Property bntEnable As Boolean
+    Private _btnEnable As Boolean
+    Public Property btnEnable As Boolean
         Get
-            Return _bntEnable
+            Return _btnEnable
         End Get
         Set(value As Boolean)
-            _bntEnable = value
+            _btnEnable = value
         End Set
     End Property
 

@@ -103,9 +103,9 @@ Public Class RAPWeb
         Dim dataXML As XmlDocument = DataRapt
         Dim scriptXML As XmlDocument = ScriptRapt
 
-        Dim wb_b As New WorkflowBuilder
-        wb_b.ScriptRapt = scriptXML
-        Dim wf As Workflow = wb_b.CreateWorkflow
+        Dim builder As New WorkflowBuilder
+        builder.ScriptRapt = scriptXML
+        Dim wf As Workflow = builder.CreateWorkflow
 
         ' run startup workflow
         If Not ignoreStartup Then
@@ -167,7 +167,7 @@ Public Class RAPWeb
     ''' Picks the data source by stepflow type. Any action returning False stops the rest and is
     ''' passed up.
     ''' </summary>
-    Private Function ExecuteStepFlow(ByVal Sf As Stepflow, Optional ByVal node As XmlNode = Nothing, Optional ByVal MessageAtrrib As XmlAttributeCollection = Nothing) As Boolean
+    Private Function ExecuteStepFlow(ByVal Sf As Stepflow, Optional ByVal node As XmlNode = Nothing, Optional ByVal MessageAttrib As XmlAttributeCollection = Nothing) As Boolean
         Dim r As Boolean = True
         Select Case Sf.TypeStepFlow
 
@@ -177,7 +177,7 @@ Public Class RAPWeb
 
                     ' Startup stepflows arrive here with no node and no attributes, so their
                     ' elements run without message data.
-                    If node Is Nothing And MessageAtrrib Is Nothing Then
+                    If node Is Nothing And MessageAttrib Is Nothing Then
 
                         r = ExecuteAct(otherElement)
                     Else
@@ -187,7 +187,7 @@ Public Class RAPWeb
                             ' Lowercased, so "MessageRoot" also selects the message attributes.
                             Select Case Sf.ElementGroup.ToLower
                                 Case "messageroot"
-                                    r = ExecuteAct(otherElement, MessageAtrrib:=MessageAtrrib)
+                                    r = ExecuteAct(otherElement, MessageAttrib:=MessageAttrib)
 
                                 Case Else
                                     ' GetNodeChild yields Nothing when no child has that name, and
@@ -345,11 +345,10 @@ Public Class RAPWeb
     ''' <remarks>This is repetitive, but to each action we must add a type;
     ''' despite there are Ienumerables who perform these roles, I preferred this way to
     ''' remain compatible with FW 3.5</remarks>
-    Private Function ExecuteAct(ByVal act As ElementBase, Optional ByVal node As XmlNode = Nothing, Optional ByVal MessageAtrrib As XmlAttributeCollection = Nothing) As Boolean
+    Private Function ExecuteAct(ByVal act As ElementBase, Optional ByVal node As XmlNode = Nothing, Optional ByVal MessageAttrib As XmlAttributeCollection = Nothing) As Boolean
 
 
         Dim r As Boolean = True
-        Dim objAction As HtmlElement
         Dim objLink As HtmlElement
         Dim objStrValue As String
         Dim objField As HtmlElement
@@ -401,10 +400,10 @@ Public Class RAPWeb
 
                             ' Every link whose InnerHtml equals Object is invoked, not just the
                             ' first.
-                            For Each objAction In wb.Document.Links
+                            For Each objLink In wb.Document.Links
 
-                                If objAction.InnerHtml = .Object Then
-                                    objAction.InvokeMember(.Invoke)
+                                If objLink.InnerHtml = .Object Then
+                                    objLink.InvokeMember(.Invoke)
 
                                 End If
                             Next
@@ -441,14 +440,14 @@ Public Class RAPWeb
                         ' if it is fixed in the script file
                         objStrValue = .Value
 
-                    ElseIf Not MessageAtrrib Is Nothing Then
+                    ElseIf Not MessageAttrib Is Nothing Then
 
 
                         ' If it departs from Layer data in the 'Messages'
 
 
-                        If MessageAtrrib(.Element) Is Nothing Then Throw New ArgumentNullException(.Element)
-                        objStrValue = MessageAtrrib(.Element).Value
+                        If MessageAttrib(.Element) Is Nothing Then Throw New ArgumentNullException(.Element)
+                        objStrValue = MessageAttrib(.Element).Value
 
                     Else
 
@@ -534,8 +533,8 @@ Public Class RAPWeb
                     ' Values are collected in parameter order as format arguments. InnerText
                     ' "item/{0}/part/{1}" with values "7" and "A" gives "item/7/part/A".
                     For Each parameterValue In .ParameterElements
-                        If Not MessageAtrrib Is Nothing Then
-                            innerTextList.Add(MessageAtrrib(parameterValue).Value)
+                        If Not MessageAttrib Is Nothing Then
+                            innerTextList.Add(MessageAttrib(parameterValue).Value)
                         Else
 
                             If GetNodeChild(node, parameterValue) Is Nothing Then
@@ -590,7 +589,7 @@ Public Class RAPWeb
                     ' continues.
                     ExecutionList(.ListIndex).WebBrowser = wb
                     ExecutionList(.ListIndex).XmlNode = node
-                    ExecutionList(.ListIndex).XmlAttributes = MessageAtrrib
+                    ExecutionList(.ListIndex).XmlAttributes = MessageAttrib
 
                     r = ExecutionList(.ListIndex).Run
 
@@ -606,7 +605,7 @@ Public Class RAPWeb
                     ' thread is busy in wait loops rather than painting.
                     _panel._pcbIco.BackgroundImage = _panel._iltIcos.Images.Item(.Image)
                     _panel._lblTit.Text = .Title
-                    _panel._btnEnvia.Enabled = .bntEnable
+                    _panel._btnEnvia.Enabled = .btnEnable
                     _panel._lblMsg.Text = .Message
                     _panel._pnlIco.BackColor = .backColor
 
@@ -622,17 +621,17 @@ Public Class RAPWeb
         Dim r As Boolean = True
         ' The time as a variable to throw a Time Out
 
-        Dim dtClost As Date
+        Dim dtStart As Date
 
         NavigateComplete = False
-        dtClost = Now
+        dtStart = Now
         wb.Navigate(URI)
         While Not NavigateComplete
             ' The browser raises DocumentCompleted only while messages are pumped on this thread,
             ' so DoEvents must stay in the loop or it never ends. The timeout is checked about
             ' every 250 ms, so the real limit is roughly 60 to 60.25 seconds.
             Threading.Thread.Sleep(250)
-            If (Now > dtClost.AddSeconds(60)) Then
+            If (Now > dtStart.AddSeconds(60)) Then
                 Throw New RAPWebWorkingException(RAPWebWorkingException.RapTypeException.NavigatetimeOut)
 
             End If
@@ -658,12 +657,10 @@ Public Class RAPWeb
     ''' <param name="timeWait">Secods to wait if is 0 disregards this</param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Private Function WaitNavigate(Optional ByVal timeWait As Integer = 0)
+    Private Function WaitNavigate(Optional ByVal timeWait As Integer = 0) As Boolean
         Dim r As Boolean = True
 
-        Dim dtClost As Date = Now
-
-        r = True
+        Dim dtStart As Date = Now
 
 
         NavigateComplete = False
@@ -672,7 +669,7 @@ Public Class RAPWeb
             Threading.Thread.Sleep(250)
             ' A timeWait of 0 or less means wait with no limit: only a completed page or Dispose
             ' ends the loop.
-            If timeWait > 0 And Now > dtClost.AddSeconds(timeWait) Then
+            If timeWait > 0 And Now > dtStart.AddSeconds(timeWait) Then
                 Throw New RAPWebWorkingException(RAPWebWorkingException.RapTypeException.NavigatetimeOut)
 
             End If

@@ -58,7 +58,7 @@ Public Class FrmPrinc
         End If
     End Sub
 
-    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub FrmPrinc_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         ' Minor is padded to two digits, so version 1.5 shows as "Ver: 1.05".
         Me.Text = String.Format("Easy WebWriter Drawback - Ver: {0:0}.{1:00}", My.Application.Info.Version.Major, My.Application.Info.Version.Minor)
@@ -153,7 +153,6 @@ Public Class FrmPrinc
     Private Sub RunScript()
         Dim ScriptPath As String
         Dim Mes As String
-        Dim MyPath As DirectoryInfo
         Dim Prediag As DrawbackPrediagnostic
         Dim StatusAn As DrawbackStatusAnalise
         Dim Postpone As DrawbackPostpone
@@ -187,10 +186,9 @@ Public Class FrmPrinc
             End Try
 
             Me.SetFormOperation(Operations.Run)
-            MyPath = New DirectoryInfo(paramStr(0).ToString)
             Script = New XmlDocument
             TranslateTxt = New TranslateFile.TranslateFile
-            TranslateTxt.TxtFile = paramStr(0).ToString
+            TranslateTxt.TxtFile = paramStr(0)
             ' Convert fills TranslateTxt.XmlObject, which becomes the script data below.
             TranslateTxt.Convert()
             Prediag = New DrawbackPrediagnostic
@@ -208,10 +206,10 @@ Public Class FrmPrinc
             ' unless its second character is also a backslash, as in a network path
             ' "\\server\share\Drawback.xml". For example, "\Script\Drawback.xml" becomes
             ' StartupPath & "\Script\Drawback.xml". Any other value is used as given.
-            If My.MySettingsProperty.Settings.Item("PathScript").ToString.Substring(0, 1) = "\" And My.MySettingsProperty.Settings.Item("PathScript").ToString.Substring(1, 1) <> "\" Then
-                ScriptPath = Application.StartupPath & My.MySettingsProperty.Settings.Item("PathScript").ToString
+            If My.Settings.PathScript.Substring(0, 1) = "\" And My.Settings.PathScript.Substring(1, 1) <> "\" Then
+                ScriptPath = Application.StartupPath & My.Settings.PathScript
             Else
-                ScriptPath = My.MySettingsProperty.Settings.Item("PathScript").ToString
+                ScriptPath = My.Settings.PathScript
             End If
 
             Script.LoadXml(File.ReadAllText(ScriptPath))
@@ -292,7 +290,7 @@ Public Class FrmPrinc
         End If
     End Sub
 
-    Private Sub WBr_ProgressChanged(ByVal sender As Object, ByVal e As System.Windows.Forms.WebBrowserProgressChangedEventArgs) Handles Wbr.ProgressChanged
+    Private Sub Wbr_ProgressChanged(ByVal sender As Object, ByVal e As System.Windows.Forms.WebBrowserProgressChangedEventArgs) Handles Wbr.ProgressChanged
         ' Maximum is set before Value so the new Value is checked against the new range. A
         ' progress of -1 marks a finished load and, like one past the maximum, fills the bar.
         Me.prbWb.Maximum = CType(e.MaximumProgress, Integer)
@@ -320,23 +318,23 @@ Public Class FrmPrinc
 
         Try
             Dim RapEnvio As RAPWeb.RAPWeb
-            Dim ObjPread As DrawbackPrediagnostic
+            Dim ObjPrediag As DrawbackPrediagnostic
             Dim ObjStatusAnl As DrawbackStatusAnalise
             Dim xmlScript As XmlDocument = New XmlDocument
-            Dim xmlData As XmlDocument = New XmlDocument
+            Dim xmlData As XmlDocument
 
             RapEnvio = New RAPWeb.RAPWeb(Me.Wbr, Me.OperationPanel)
-            ObjPread = New DrawbackPrediagnostic
+            ObjPrediag = New DrawbackPrediagnostic
             ObjStatusAnl = New DrawbackStatusAnalise
 
 
-            RapEnvio.ExecutionList.Add(ObjPread)
+            RapEnvio.ExecutionList.Add(ObjPrediag)
             RapEnvio.ExecutionList.Add(ObjStatusAnl)
 
-            If My.MySettings.Default.Item("PathScript").ToString.Substring(0, 1) = "\" And My.MySettings.Default.Item("PathScript").ToString.Substring(1, 1) <> "\" Then
-                xmlScript.LoadXml(File.ReadAllText(Application.StartupPath & My.MySettings.Default.Item("PathScript").ToString))
+            If My.Settings.PathScript.Substring(0, 1) = "\" And My.Settings.PathScript.Substring(1, 1) <> "\" Then
+                xmlScript.LoadXml(File.ReadAllText(Application.StartupPath & My.Settings.PathScript))
             Else
-                xmlScript.LoadXml(File.ReadAllText(My.MySettings.Default.Item("PathScript").ToString))
+                xmlScript.LoadXml(File.ReadAllText(My.Settings.PathScript))
             End If
 
             ' This relies on objStatus.Prediagnostic having been set in RunScript. The button is
@@ -379,7 +377,7 @@ Public Class FrmPrinc
         Dim TranslateTxt As TranslateXMLtoTxt
 
         TranslateTxt = New TranslateXMLtoTxt
-        MyPath = New DirectoryInfo(paramStr(0).ToString)
+        MyPath = New DirectoryInfo(paramStr(0))
         TranslateTxt.XmlObject = xmlDoc
 
         If lblTit.Text = "Erro na Execução" Then
@@ -404,34 +402,34 @@ Public Class FrmPrinc
 
         Dim Translate As TranslateFile.TranslateFile = New TranslateFile.TranslateFile
         Dim ObjXml As XmlDocument = Translate.CreateDocument("Drawback", "Input")
-        Dim Elmt1 As XmlElement
-        Dim Elmt2 As XmlElement
-        Dim Elmt3 As XmlElement
-        Dim Elmt4 As XmlElement
-        Dim Elmt5 As XmlElement
+        Dim ElmtMessages As XmlElement
+        Dim ElmtRoot As XmlElement
+        Dim ElmtMessage As XmlElement
+        Dim ElmtHeader As XmlElement
+        Dim ElmtField As XmlElement
         Dim Attr As XmlAttribute
 
-        Elmt2 = ObjXml.DocumentElement
-        Elmt1 = ObjXml.CreateElement("Messages")
-        Elmt3 = ObjXml.CreateElement("Message")
-        Elmt4 = ObjXml.CreateElement("Header")
+        ElmtRoot = ObjXml.DocumentElement
+        ElmtMessages = ObjXml.CreateElement("Messages")
+        ElmtMessage = ObjXml.CreateElement("Message")
+        ElmtHeader = ObjXml.CreateElement("Header")
 
         Attr = ObjXml.CreateAttribute("Id")
         Attr.InnerText = "0"
-        Elmt3.Attributes.Append(Attr)
+        ElmtMessage.Attributes.Append(Attr)
         Attr = ObjXml.CreateAttribute("Type")
         Attr.InnerText = "EnviaAnalise"
-        Elmt3.Attributes.Append(Attr)
+        ElmtMessage.Attributes.Append(Attr)
 
-        Elmt5 = ObjXml.CreateElement("IDPedido")
-        Elmt5.InnerText = idPedido
-        Elmt4.AppendChild(Elmt5)
-        Elmt5 = ObjXml.CreateElement("IDAto")
-        Elmt5.InnerText = numeroAto
-        Elmt4.AppendChild(Elmt5)
-        Elmt3.AppendChild(Elmt4)
-        Elmt1.AppendChild(Elmt3)
-        Elmt2.AppendChild(Elmt1)
+        ElmtField = ObjXml.CreateElement("IDPedido")
+        ElmtField.InnerText = idPedido
+        ElmtHeader.AppendChild(ElmtField)
+        ElmtField = ObjXml.CreateElement("IDAto")
+        ElmtField.InnerText = numeroAto
+        ElmtHeader.AppendChild(ElmtField)
+        ElmtMessage.AppendChild(ElmtHeader)
+        ElmtMessages.AppendChild(ElmtMessage)
+        ElmtRoot.AppendChild(ElmtMessages)
 
         Return ObjXml
 
@@ -446,20 +444,18 @@ Public Class FrmPrinc
 
         Dim Translate As TranslateFile.TranslateFile = New TranslateFile.TranslateFile
         Dim ObjXml As XmlDocument = Translate.CreateDocument("Drawback", "Output")
+        Dim ELMT_ROOT As XmlElement
         Dim ELMT_MESSAGES As XmlElement
-        Dim ELMT_MESSAGE As XmlElement
         Dim ELMT As XmlElement
         Dim Attr As XmlAttribute
 
-        ' ELMT_MESSAGES holds the document root here, and the Messages element is appended to it
-        ' at the end.
-        ELMT_MESSAGES = ObjXml.DocumentElement
-        ELMT_MESSAGE = ObjXml.CreateElement("Messages")
+        ELMT_ROOT = ObjXml.DocumentElement
+        ELMT_MESSAGES = ObjXml.CreateElement("Messages")
         ELMT = ObjXml.CreateElement("Message")
 
         Attr = ObjXml.CreateAttribute("Count")
         Attr.InnerText = "1"
-        ELMT_MESSAGE.Attributes.Append(Attr)
+        ELMT_MESSAGES.Attributes.Append(Attr)
         Attr = ObjXml.CreateAttribute("Id")
         Attr.InnerText = "1"
         ELMT.Attributes.Append(Attr)
@@ -578,22 +574,14 @@ Public Class FrmPrinc
 
         End With
 
-        ELMT_MESSAGE.AppendChild(ELMT)
-        ELMT_MESSAGES.AppendChild(ELMT_MESSAGE)
+        ELMT_MESSAGES.AppendChild(ELMT)
+        ELMT_ROOT.AppendChild(ELMT_MESSAGES)
 
         Return ObjXml
 
     End Function
 
 #End Region
-
-    Private Sub Wbr_DocumentCompleted(ByVal sender As Object, ByVal e As System.Windows.Forms.WebBrowserDocumentCompletedEventArgs) Handles Wbr.DocumentCompleted
-
-    End Sub
-
-    Private Sub pnlIco_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles pnlIco.Paint
-
-    End Sub
 
     ''' <summary>
     ''' Holds the last completed operation and the execution entry it produced. Only the property

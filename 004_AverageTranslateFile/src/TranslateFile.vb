@@ -80,7 +80,6 @@ Public Class TranslateFile
             Dim nodeBodyImportation As XmlElement
             Try
                 'Inicio da criação do XML
-                xmlDoc = New XmlDocument
                 ' All nodes must be created from this document, because a node can only be
                 ' appended to the document that created it.
                 xmlDoc = Me.CreateDocument("Drawback", "Input")
@@ -418,7 +417,6 @@ Public Class TranslateFile
         Dim xRoot As XmlElement
         Dim xDocInfo As XmlElement
         Dim xElement As XmlElement
-        Dim sr1 As StreamReader = Nothing
         Dim attServiceName As XmlAttribute
         Dim attTypeAction As XmlAttribute
 

@@ -17,8 +17,6 @@ Public Class TranslateXMLtoTxt
         End Set
     End Property
 
-    Private _XmlFile As String
-
     Private _XmlObject As XmlDocument
     Public Property XmlObject() As XmlDocument
         Get
